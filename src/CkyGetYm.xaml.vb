@@ -132,6 +132,13 @@ Partial Public Class CkyGetYm
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A double-click on a row does what OK does.
+    ''' </summary>
+    Private Sub XdgdDialog_MouseDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+        Call CkrSelectDialogButton_OnOkClick(sender, e)
+    End Sub
+
     Private Sub CkrSelectDialogButton_OnCancelClick(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles ckrSelectDialogButton.OnCancelClick
         Try
             Me.DialogResult = False

@@ -375,6 +375,13 @@ Partial Public Class CkyGetYmJidoSiwake
     End Sub
 
     ''' <summary>
+    ''' ダブルクリック（確定と同じ）
+    ''' </summary>
+    Private Sub XdgdDialog_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+        Call CkrSelectDialogButton_OnOkClick(sender, e)
+    End Sub
+
+    ''' <summary>
     ''' キャンセル
     ''' </summary>
     Private Sub CkrSelectDialogButton_OnCancelClick(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ckrSelectDialogButton.OnCancelClick

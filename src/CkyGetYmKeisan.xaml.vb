@@ -218,6 +218,13 @@ Partial Public Class CkyGetYmKeisan
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A double-click on a row does what OK does.
+    ''' </summary>
+    Private Sub XdgdDialog_MouseDoubleClick(sender As Object, e As Input.MouseButtonEventArgs)
+        CkrSelectDialogButton_OnOkClick(sender, e)
+    End Sub
+
     Private Sub CkrSelectDialogButton_OnCancelClick(sender As Object, e As RoutedEventArgs) Handles ckrSelectDialogButton.OnCancelClick
         Try
             Me.DialogResult = False

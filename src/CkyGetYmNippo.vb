@@ -117,6 +117,13 @@ Partial Public Class CkyGetYmNippo
     End Sub
 
     '---------------------------
+    'グリッドダブルクリック時（OKボタンと同じ）
+    '---------------------------
+    Private Sub XdgdDialog_MouseDoubleClick(sender As Object, e As Input.MouseButtonEventArgs)
+        Call CkrSelectDialogButton_OnOkClick(sender, e)
+    End Sub
+
+    '---------------------------
     'キャンセルボタンクリック時
     '---------------------------
     Private Sub CkrSelectDialogButton_OnCancelClick(sender As Object, e As RoutedEventArgs) Handles ckrSelectDialogButton.OnCancelClick

@@ -162,6 +162,13 @@ Partial Public Class CkyGetZengetuKazei
     End Sub
 
     ''' <summary>
+    ''' グリッドダブルクリックイベント（OKボタンと同じ）
+    ''' </summary>
+    Private Sub XdgdDialog_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+        Call CkrSelectDialogButton_OnOkClick(sender, e)
+    End Sub
+
+    ''' <summary>
     ''' キャンセルボタンクリックイベント
     ''' </summary>
     ''' <param name="sender"></param>
