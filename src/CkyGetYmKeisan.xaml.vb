@@ -533,7 +533,7 @@ Partial Public Class CkyGetYmKeisan
                                 objCols.PayDayDsp = ""
                                 objCols.FirstDayDsp = ""
                                 objCols.LastDayDsp = ""
-                                objCols.YmDsp = "未処理"
+                                objCols.YmDsp2 = "未処理"
                                 objList.Add(objCols)
                             Next
                         End If
@@ -559,7 +559,7 @@ Partial Public Class CkyGetYmKeisan
                             objCols.PayDayDsp = ""
                             objCols.FirstDayDsp = ""
                             objCols.LastDayDsp = ""
-                            objCols.YmDsp = "未処理"
+                            objCols.YmDsp2 = "未処理"
                             objList.Add(objCols)
                         Next
                     Else
@@ -575,7 +575,7 @@ Partial Public Class CkyGetYmKeisan
                             objCols.PayDayDsp = ""
                             objCols.FirstDayDsp = ""
                             objCols.LastDayDsp = ""
-                            objCols.YmDsp = "未処理"
+                            objCols.YmDsp2 = "未処理"
                             objList.Add(objCols)
                         Next
                     End If

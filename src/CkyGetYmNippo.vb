@@ -189,7 +189,7 @@ Partial Public Class CkyGetYmNippo
                     End If
                 ElseIf intKbn = 0 Then '再作成ではない場合
                     'SELECTされた年月をSF001に更新(再作成時は行わない)
-                    cri = String.Format("UPDATE SF001 SET 現在処理月 = {0} WHERE 会社コード={1} ", IsShoriMonth, IsCompCd)
+                    cri = String.Format("UPDATE SF001 SET 現在処理月 = {0} WHERE 会社コード={1} ", IsYm, IsCompCd)
                     f_clsConKyu.ExecuteNonQuery(cri)
                     Me.DialogResult = True
                 Else
@@ -279,7 +279,7 @@ Partial Public Class CkyGetYmNippo
             cmd.AppendLine(",SF001.*")
             cmd.AppendLine("FROM SF010")
             cmd.AppendLine("LEFT JOIN SF001 ON SF010.会社コード = SF001.会社コード ")
-            cmd.AppendFormat(" WHERE SF010.会社コード={0} AND {1}", IsCompCd, where)
+            cmd.AppendFormat(" WHERE SF010.会社コード={0} AND ({1})", IsCompCd, where)
             cmd.AppendLine("ORDER BY 処理月数")
 
             f_clsConKyu.Open()

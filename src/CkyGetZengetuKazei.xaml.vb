@@ -256,9 +256,9 @@ Partial Public Class CkyGetZengetuKazei
             .AppendLine(",SF001.*")
             .AppendLine("FROM SF010")
             .AppendLine("LEFT JOIN SF001 ON SF010.会社コード = SF001.会社コード ")
-            ' AppendFormat adds no line break, so the trailing space in each strWHERE is what
-            ' keeps ORDER BY apart from the condition.
-            .AppendFormat(" WHERE SF010.会社コード={0} AND {1}", IsCompCd, strWHERE)
+            ' The brackets keep the OR of the current year inside the company filter. AppendFormat
+            ' adds no line break, so the closing bracket keeps ORDER BY apart from the condition.
+            .AppendFormat(" WHERE SF010.会社コード={0} AND ({1})", IsCompCd, strWHERE)
             .AppendLine("ORDER BY 処理月数")
         End With
 

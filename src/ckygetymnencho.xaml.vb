@@ -342,9 +342,9 @@ Public Class CkyGetYmNencho
         If IsShoriMonth > 0 Then
             Dim findFlg As Boolean = False
             For i = 0 To xdgdDialog.Records.Count - 1
-                ' Activates the first record whose Ym equals IsShoriMonth. If none matches, the
-                ' first displayed record is used.
-                If CkrFunc.CnvCInt(CType(xdgdDialog.Records(i), DataRecord).Cells("Ym").Value, 0).Equals(Me.IsShoriMonth) Then
+                ' Activates the first record whose ShoriMonth equals IsShoriMonth. If none matches,
+                ' the first displayed record is used.
+                If CkrFunc.CnvCInt(CType(xdgdDialog.Records(i), DataRecord).Cells("ShoriMonth").Value, 0).Equals(Me.IsShoriMonth) Then
                     xdgdDialog.ActiveRecord = xdgdDialog.Records(i)
                     xdgdDialog.Records(i).IsActive = True
                     ' Scrolls to the last record first, so the next scroll moves back up to the
