@@ -71,7 +71,7 @@ Public Class KysDb
     ''' </summary>
     Public Shared Function GetShoriTsuki(con As DataConnection, compCode As Integer) As Integer
         Try
-            Return CInt(con.ExecuteScaler("SELECT 現在処理月 FROM SF001 WHERE 会社コード = @comp", Keys(compCode, 0)))
+            Return CInt(con.ExecuteScaler("SELECT 現在処理月 FROM SF001 WHERE 会社コード = @comp", New SqlParameter("@comp", compCode)))
         Catch
             Return -1
         End Try
