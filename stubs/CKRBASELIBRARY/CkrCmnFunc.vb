@@ -33,7 +33,7 @@ Public Class CkrCmnFunc
                                           If(isNendo, "年度", "年月"), shoriMonth)
         Dim value As Integer = CkrFunc.CnvCInt(New COMLIBRARY.DataConnection(CKRConnectionInfo.ConnectionStringKyu).ExecuteScaler(sql, New SqlParameter("@id", 1)))
         If value = 0 Then Return "未処理"
-        Return If(isNendo, CkrFunc.ConvertDate.EraText(value * 10000 + 1231, "ggy年度"), CkrFunc.ConvertDate.EraText(value * 100 + 1, "ggy年M月"))
+        Return If(isNendo, CkrFunc.ConvertDate.EraText(value * 10000 + 1231, "ggy年度"), CkrFunc.ConvertDate.convertEra(value * 100 + 1, ENM_GNEGO_CONV.ENM_EraNameAndTheYearOfTheEra, Nothing))
     End Function
 
     ''' <summary>
