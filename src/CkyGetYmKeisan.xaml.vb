@@ -285,6 +285,7 @@ Partial Public Class CkyGetYmKeisan
                 frmNewYm = New CkySetNewYm(f_clsConKyu, Me.IsCompCd, Me.IsShoriMonth)
                 ' ShowDialog returns a nullable Boolean, and Nothing is treated like False here.
                 If frmNewYm.ShowDialog() Then
+                    Me.IsYm = frmNewYm.p_intSyoriYm
                     Me.IsFirstDay = frmNewYm.p_intNipoSYmd
                     Me.IsLastDay = frmNewYm.p_intNipoEYmd
                     Me.IsPayDay = frmNewYm.p_intShikyuYmd
@@ -336,6 +337,7 @@ Partial Public Class CkyGetYmKeisan
             frmNewYm = New CkySetNewYm(f_clsConKyu, Me.IsCompCd, Me.IsShoriMonth)
             If frmNewYm.ShowDialog() Then
                 Me.IsShoriMonth = frmNewYm.p_intSyoriTuki
+                Me.IsYm = frmNewYm.p_intSyoriYm
                 Me.IsFirstDay = frmNewYm.p_intNipoSYmd
                 Me.IsLastDay = frmNewYm.p_intNipoEYmd
                 Me.IsPayDay = frmNewYm.p_intShikyuYmd

@@ -382,12 +382,13 @@ Public Class CkySetNewYm
 
         intLastShoriYm = 0
         ' Periods 14-18, 34-38 and 54-58 are bonus periods (intShoKyuKbn 2). Their previous values
-        ' come from what SetDataBinding loaded into m_clsMain.
+        ' come from what SetDataBinding loaded into m_clsMain, and Get_SF010 reads their own row.
         If (f_intSyoriTuki >= 14 AndAlso f_intSyoriTuki <= 18) _
             OrElse (f_intSyoriTuki >= 34 AndAlso f_intSyoriTuki <= 38) _
             OrElse (f_intSyoriTuki >= 54 AndAlso f_intSyoriTuki <= 58) Then
 
             intShoKyuKbn = 2
+            intStartTukisu = f_intSyoriTuki
             intLastShoriYm = m_clsMain.SyoriYm
             intLastShikyuYmd = m_clsMain.SikyuYmd
 
@@ -565,6 +566,7 @@ Public Class CkySetNewYm
         End If
 
 LOOP_EXIT:
+        xtxtSyoriYm.IsEnabled = (m_clsMain.SyoriYm = 0)
         Return True
     End Function
     ''' <summary>
@@ -800,6 +802,13 @@ LOOP_EXIT:
                         strSql = String.Format("UPDATE SF010 SET 賞与税計算用前回給与月数 = {0} WHERE 会社コード={1} AND 処理月数 = {2} ",
                                                m_clsMain.ZenTuki, f_intCompCode, f_intSyoriTuki)
                         f_clsConKyu.ExecuteNonQuery(strSql)
+                    Else
+                        ' SetRireki2 carries the base days from the period before, so the typed
+                        ' value is written over them.
+                        f_clsConKyu.ExecuteNonQuery("UPDATE SF010 SET 月基準日数 = @月基準日数 WHERE 会社コード = @会社コード AND 処理月数 = @処理月数",
+                                                    New SqlClient.SqlParameter("@月基準日数", intKijyunDay),
+                                                    New SqlClient.SqlParameter("@会社コード", f_intCompCode),
+                                                    New SqlClient.SqlParameter("@処理月数", f_intSyoriTuki))
                     End If
 
 

@@ -193,6 +193,7 @@ Public Class CkyGetYmNencho
                 Dim dlg As New CkySetNewNendo(f_clsConKyu, IsCompCd, IsShoriMonth, IsShoriKbn)
                 ' If the setup dialog is cancelled, this dialog stays open for another choice.
                 If dlg.ShowDialog Then
+                    IsYm = dlg.p_intSyoriYm
                     IsDspYm = CkrCmnFunc.GetKyuyoShoriYM(False, IsShoriMonth, CkrCmnFunc.ENM_MAKESHORIYM_MODE.Normal)
                     DialogResult = True
                 End If
@@ -227,6 +228,7 @@ Public Class CkyGetYmNencho
             'ダイアログの表示
             Dim dlg As New CkySetNewNendo(f_clsConKyu, IsCompCd, IsShoriMonth, 1)
             If dlg.ShowDialog Then
+                IsYm = dlg.p_intSyoriYm
                 IsDspYm = CkrCmnFunc.GetKyuyoShoriYM(False, IsShoriMonth, CkrCmnFunc.ENM_MAKESHORIYM_MODE.Normal)
                 DialogResult = True
             End If

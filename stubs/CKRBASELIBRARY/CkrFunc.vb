@@ -35,14 +35,14 @@ Public Module CkrFunc
     Public Class ConvertDate
         ''' <summary>
         ''' A yyyymmdd date as era text: era, year and month, or with ENM_EraNameAndTheYear also the
-        ''' day. 0 gives "".
+        ''' day. A value that is no date, such as 0 or one whose month is 0, gives "".
         ''' </summary>
         Public Shared Function convertEra(yyyymmdd As Integer, mode As ENM_GNEGO_CONV, con As COMLIBRARY.DataConnection) As String
             Return EraText(yyyymmdd, If(mode = ENM_GNEGO_CONV.ENM_EraNameAndTheYear, "ggy年M月d日", "ggy年M月"))
         End Function
 
         Friend Shared Function EraText(yyyymmdd As Integer, format As String) As String
-            If yyyymmdd = 0 Then Return ""
+            If yyyymmdd \ 100 Mod 100 = 0 Then Return ""
             Dim culture As New CultureInfo("ja-JP")
             culture.DateTimeFormat.Calendar = New JapaneseCalendar()
             Return New Date(yyyymmdd \ 10000, yyyymmdd \ 100 Mod 100, yyyymmdd Mod 100).ToString(format, culture)
