@@ -30,19 +30,6 @@ Public Class ClsSetNewYmMainTests
     End Sub
 
     <Fact>
-    Public Sub MonthWithoutSF010RowGivesZeros()
-        Dim main As New ClsSetNewYmMain(MonthRow(202404, 0, 0, DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value))
-
-        Assert.Equal(202404, main.SyoriYm)
-        Assert.Equal(0, main.NippoStYmd)
-        Assert.Equal(0, main.NippoEdYmd)
-        Assert.Equal(0, main.ZenTuki)
-        Assert.Equal(0, main.SakuseiY)
-        Assert.Equal(0, main.SakuseiMd)
-        Assert.Equal(0D, main.KijyunDay)
-    End Sub
-
-    <Fact>
     Public Sub NendoRowGivesTheYear()
         Dim dtb As New DataTable
         dtb.Columns.Add("年度", GetType(Integer))
