@@ -50,8 +50,8 @@ Friend Class ClsSetNewYmMain
             Return _SakuseiY
         End Get
         Set(ValueY As Integer)
-            ' Every setter in this class passes False. PropertyChanged is therefore never raised
-            ' here, and a bound view will not refresh when a value changes.
+            ' SakuseiY, SakuseiMd, ZenTuki and ZenYm pass False and raise no PropertyChanged: the
+            ' window writes them to its controls itself. The five bound properties raise it.
             SetValue(_SakuseiY, ValueY, EqualityComparer(Of Integer).Default, False)
         End Set
     End Property
@@ -70,7 +70,7 @@ Friend Class ClsSetNewYmMain
             Return _SyoriYm
         End Get
         Set(ValueYm As Integer)
-            SetValue(_SyoriYm, ValueYm, EqualityComparer(Of Integer).Default, False)
+            SetValue(_SyoriYm, ValueYm, EqualityComparer(Of Integer).Default)
         End Set
     End Property
     Private _SikyuYmd As Integer
@@ -79,7 +79,7 @@ Friend Class ClsSetNewYmMain
             Return _SikyuYmd
         End Get
         Set(ValueYmd As Integer)
-            SetValue(_SikyuYmd, ValueYmd, EqualityComparer(Of Integer).Default, False)
+            SetValue(_SikyuYmd, ValueYmd, EqualityComparer(Of Integer).Default)
         End Set
     End Property
     Private _NippoStYmd As Integer
@@ -88,7 +88,7 @@ Friend Class ClsSetNewYmMain
             Return _NippoStYmd
         End Get
         Set(ValueYmd As Integer)
-            SetValue(_NippoStYmd, ValueYmd, EqualityComparer(Of Integer).Default, False)
+            SetValue(_NippoStYmd, ValueYmd, EqualityComparer(Of Integer).Default)
         End Set
     End Property
     Private _NippoEdYmd As Integer
@@ -97,7 +97,7 @@ Friend Class ClsSetNewYmMain
             Return _NippoEdYmd
         End Get
         Set(ValueYmd As Integer)
-            SetValue(_NippoEdYmd, ValueYmd, EqualityComparer(Of Integer).Default, False)
+            SetValue(_NippoEdYmd, ValueYmd, EqualityComparer(Of Integer).Default)
         End Set
     End Property
     Private _ZenTuki As Integer
@@ -124,7 +124,7 @@ Friend Class ClsSetNewYmMain
             Return _KijyunDay
         End Get
         Set(ValueDec As Decimal)
-            SetValue(_KijyunDay, ValueDec, EqualityComparer(Of Decimal).Default, False)
+            SetValue(_KijyunDay, ValueDec, EqualityComparer(Of Decimal).Default)
         End Set
     End Property
 #End Region
