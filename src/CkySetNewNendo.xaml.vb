@@ -98,7 +98,12 @@ Public Class CkySetNewNendo
             End If
 
             '対処処理
-            UpdateMainData()
+            ' An error result closes the dialog as cancelled, so the caller does not read the
+            ' values as saved.
+            If UpdateMainData() <> KYS_RTN_NORMAL Then
+                DialogResult = False
+                Exit Sub
+            End If
             'OKを返して閉じる
             DialogResult = True
 
@@ -136,7 +141,10 @@ Public Class CkySetNewNendo
             '処理区分代入（履歴レコードを削除して再作成）
             f_intKbn = KYS_RTN_NODATA
             '対処処理
-            UpdateMainData()
+            If UpdateMainData() <> KYS_RTN_NORMAL Then
+                DialogResult = False
+                Exit Sub
+            End If
             'OKを返して閉じる
             DialogResult = True
 
@@ -309,6 +317,10 @@ Public Class CkySetNewNendo
                 ' The recreate path deletes the month's history and then sets intNewKbn to 0, so
                 ' the create branch below rebuilds it inside the same transaction.
                 intRtn = CKYBASELIBRARY.KysDb.DelRireki(f_clsConKyu, KYS_RTN_NODATA, intShoKyuKbn, f_intCompCode, f_intSyoriTuki)
+                If intRtn = KYS_RTN_ERROR Then
+                    Call f_clsConKyu.RollbackTransaction()
+                    Return KYS_RTN_ERROR
+                End If
                 intNewKbn = KYS_RTN_NORMAL
             End If
 
@@ -381,6 +393,7 @@ Public Class CkySetNewNendo
             ' Any exception rolls back everything written since BeginTransaction, including the
             ' deletion done on the recreate path.
             f_clsConKyu.RollbackTransaction()
+            CkrMessage.ShowErrorMessage(ex, "")
             Return KYS_RTN_ERROR
         Finally
             ' The connection is closed on every path, including the early returns after a

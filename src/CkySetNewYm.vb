@@ -183,7 +183,12 @@ Public Class CkySetNewYm
             End If
 
             'データの更新
-            UpdateMainData()
+            ' An error result closes the dialog as cancelled, so the caller does not read the
+            ' values as saved.
+            If UpdateMainData() <> KYS_RTN_NORMAL Then
+                Me.DialogResult = False
+                Exit Sub
+            End If
 
             Me.DialogResult = True
 
@@ -238,7 +243,10 @@ Public Class CkySetNewYm
             f_intKbn = 1
 
 
-            UpdateMainData()
+            If UpdateMainData() <> KYS_RTN_NORMAL Then
+                Me.DialogResult = False
+                Exit Sub
+            End If
 
             Dim CenBase As New CKYBASELIBRARY.NippoShukei
 
@@ -277,7 +285,10 @@ Public Class CkySetNewYm
                 Exit Sub
             End If
 
-            UpdateMainData2()
+            If UpdateMainData2() <> KYS_RTN_NORMAL Then
+                Me.DialogResult = False
+                Exit Sub
+            End If
 
             ' This reloads for the period UpdateMainData2 stepped back to.
             InitialMainData()
@@ -496,7 +507,8 @@ Public Class CkySetNewYm
 
         m_clsMain.SyoriYm = intZenKlkYm
 
-        If intLastShikyuYmd <> 0 Then
+        ' A bonus period's pay date is its own, as loaded, so only monthly periods move one.
+        If intLastShikyuYmd <> 0 AndAlso intShoKyuKbn = 1 Then
 
             ' intNippouSime is set only by Get_SF010, which runs after this call. On the first
             ' load it is still 0 here, so the pay date moves only by AddMonths.
@@ -763,6 +775,11 @@ LOOP_EXIT:
             '履歴ファイルの削除
             If f_intKbn = 1 Then
                 intRet = KysDb.DelRireki(f_clsConKyu, 2, intShoKyuKbn, f_intCompCode, f_intSyoriTuki)
+                If intRet = -1 Then
+                    f_clsConKyu.RollbackTransaction()
+
+                    Return KYS_RTN_ERROR
+                End If
 
                 intNewKbn = 0
             End If
@@ -927,6 +944,7 @@ LOOP_EXIT:
 
         Catch ex As Exception
             f_clsConKyu.RollbackTransaction()
+            Call CkrMessage.ShowErrorMessage(ex, "")
             Return KYS_RTN_ERROR
         Finally
             f_clsConKyu.Close()
@@ -955,6 +973,11 @@ LOOP_EXIT:
 
             '履歴ファイルの削除
             intRet = KysDb.DelRireki(f_clsConKyu, 1, intShoKyuKbn, f_intCompCode, f_intSyoriTuki)
+            If intRet = -1 Then
+                f_clsConKyu.RollbackTransaction()
+
+                Return KYS_RTN_ERROR
+            End If
 
             ' After a delete the current period steps back one. Periods 19 and 20 step back to the
             ' latest of 13 down to 1 that has a processing month.
@@ -987,6 +1010,8 @@ LOOP_EXIT:
                 f_clsConKyu.ExecuteNonQuery(strSql)
             Else
 
+                ' Deleting bonus period 14 steps back to the latest of 13 down to 1 that has a
+                ' processing month, or to 0 when none has one.
                 If intShoriTuki = 13 Then
 
                     For Each dtr As DataRow In dtbSF001.Rows
@@ -997,10 +1022,11 @@ LOOP_EXIT:
 
                             If CkrFunc.CnvCInt(dtr.Item(strFld), 0) <> 0 Then
                                 intShoriTuki = intIdx
+                                Exit Do
                             End If
 
                             intIdx = intIdx - 1
-                        Loop While intIdx >= 0
+                        Loop While intIdx >= 1
 
                         If intIdx = 0 Then
                             intShoriTuki = 0
@@ -1040,6 +1066,7 @@ LOOP_EXIT:
 
         Catch ex As Exception
             f_clsConKyu.RollbackTransaction()
+            Call CkrMessage.ShowErrorMessage(ex, "")
 
             Return KYS_RTN_ERROR
         Finally
