@@ -68,7 +68,7 @@ Public Class CkySetNewNendo
         f_intSyoriTuki = intSyoriTuki
         ' These fields are Shared, so each new dialog resets the mode to normal rather than
         ' inheriting the previous dialog's value.
-        f_intKbn = KYS_RTN_NORMAL
+        f_intKbn = 0
 
         f_intNenchoKbn = NenchoKbn
 
@@ -139,7 +139,7 @@ Public Class CkySetNewNendo
                 Exit Sub
             End If
             '処理区分代入（履歴レコードを削除して再作成）
-            f_intKbn = KYS_RTN_NODATA
+            f_intKbn = 1
             '対処処理
             If UpdateMainData() <> KYS_RTN_NORMAL Then
                 DialogResult = False
@@ -190,7 +190,7 @@ Public Class CkySetNewNendo
         For Each dtr As DataRow In dtbSF001.Rows
             strTuki = $"年度{f_intSyoriTuki}"
             '現在処理年月があればフラグ変更あり　
-            If CkrFunc.CnvCInt(dtr(strTuki), KYS_RTN_NORMAL) <> KYS_RTN_NORMAL Then
+            If CkrFunc.CnvCInt(dtr(strTuki), 0) <> 0 Then
                 intNewKbn = 1
             Else
                 intNewKbn = 0
@@ -266,11 +266,11 @@ Public Class CkySetNewNendo
             Else
                 For Each objDatarow As DataRow In objTable.Rows
                     ' A zero or unconvertible year value is treated as no year, meaning new data.
-                    If CkrFunc.CnvCInt(objDatarow("年度"), KYS_RTN_NORMAL) = KYS_RTN_NORMAL Then
-                        intNewKbn = KYS_RTN_NORMAL
+                    If CkrFunc.CnvCInt(objDatarow("年度"), 0) = 0 Then
+                        intNewKbn = 0
                         intRtn = KYS_RTN_NODATA
                     Else
-                        intNewKbn = KYS_RTN_NODATA
+                        intNewKbn = 1
                         intRtn = KYS_RTN_NORMAL
                     End If
                     ' The instance built from the row replaces the blank one from InitialMainData,
@@ -313,15 +313,15 @@ Public Class CkySetNewNendo
             Call f_clsConKyu.BeginTransaction()
 
             '処理区分 = 1 の場合は、履歴レコードを削除してから再作成を行う（　再作成対象区分（0:すべて）で更新 ）
-            If f_intKbn = KYS_RTN_NODATA Then
+            If f_intKbn = 1 Then
                 ' The recreate path deletes the month's history and then sets intNewKbn to 0, so
                 ' the create branch below rebuilds it inside the same transaction.
-                intRtn = CKYBASELIBRARY.KysDb.DelRireki(f_clsConKyu, KYS_RTN_NODATA, intShoKyuKbn, f_intCompCode, f_intSyoriTuki)
+                intRtn = CKYBASELIBRARY.KysDb.DelRireki(f_clsConKyu, 1, intShoKyuKbn, f_intCompCode, f_intSyoriTuki)
                 If intRtn = KYS_RTN_ERROR Then
                     Call f_clsConKyu.RollbackTransaction()
                     Return KYS_RTN_ERROR
                 End If
-                intNewKbn = KYS_RTN_NORMAL
+                intNewKbn = 0
             End If
 
 
@@ -338,20 +338,20 @@ Public Class CkySetNewNendo
                     intCnt = 13
                     Do
                         strTuki = $"年月{intCnt}"
-                        If CkrFunc.CnvCInt(dtr(strTuki), KYS_RTN_NORMAL) <> KYS_RTN_NORMAL Then
+                        If CkrFunc.CnvCInt(dtr(strTuki), 0) <> 0 Then
                             intTuki = intCnt
                             Exit Do
                         End If
                         intCnt -= 1
-                    Loop Until intCnt < KYS_RTN_NORMAL
+                    Loop Until intCnt < 0
                 End If
 
             Next
             '新規データの場合、履歴レコード作成（SF009）
-            If intNewKbn = KYS_RTN_NORMAL Then
+            If intNewKbn = 0 Then
                 'SF009　履歴レコードを作成する。
                 'add 2011/11/11
-                intRtn = CKYBASELIBRARY.KysDb.SetRireki2(f_clsConKyu, f_intCompCode, f_intSyoriTuki, m_clsMain.SyoriY, KYS_RTN_NORMAL, KYS_RTN_NORMAL, KYS_RTN_NORMAL, intTuki)
+                intRtn = CKYBASELIBRARY.KysDb.SetRireki2(f_clsConKyu, f_intCompCode, f_intSyoriTuki, m_clsMain.SyoriY, 0, 0, 0, intTuki)
                 If intRtn = KYS_RTN_ERROR Then
                     Call f_clsConKyu.RollbackTransaction()
                     Return KYS_RTN_ERROR
@@ -410,7 +410,7 @@ Public Class CkySetNewNendo
     ''' <remarks></remarks>
     Public Function CheckInput() As Integer
         '処理月の未入力チェック
-        If m_clsMain.SyoriY = KYS_RTN_NORMAL Then
+        If m_clsMain.SyoriY = 0 Then
             CkrMessage.ShowInfomation("処理年月が未入力です。")
             xtxtSyoriYm.Focus()
             Return KYS_RTN_NODATA
@@ -437,7 +437,7 @@ Public Class CkySetNewNendo
         Try
             dtbSF001 = f_clsConKyu.GetTableSchema(strSQL, True)
             '該当なし
-            If dtbSF001.Rows.Count <= KYS_RTN_NORMAL Then
+            If dtbSF001.Rows.Count <= 0 Then
                 Return KYS_RTN_NODATA
             End If
         Catch ex As Exception

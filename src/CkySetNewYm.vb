@@ -10,10 +10,6 @@ Public Class CkySetNewYm
     Public Const KYS_MSG_ZENKYUTUKIINVALID As String = "入力された前月給与計算月が不正です。"
     Public Const KYS_MSG_ZENKYUTUKINOCHG As String = "作成済の前月給与計算月が変更されました。" & vbNewLine & vbNewLine & "変更する場合は『確定』ではなく『再作成』を選択してください。"
     Public Const KYS_MSG_DATADELETE2 As String = "初期化されたデータは復元できません！ " & vbNewLine & vbNewLine & " 本当に削除してもよろしいですか？ "
-    ''' <summary>
-    ''' 0 also serves as the plain zero in many comparisons and as CnvCInt's default. Changing it
-    ''' would change those tests as well.
-    ''' </summary>
     Private Const KYS_RTN_NORMAL As Integer = 0
     Private Const KYS_RTN_NODATA As Integer = 1
     Private Const KYS_RTN_ERROR As Integer = -1
@@ -377,7 +373,7 @@ Public Class CkySetNewYm
         For Each dtr As DataRow In dtbSF001.Rows
 
             strSQL = String.Format("年月{0}", f_intSyoriTuki)
-            If CnvCInt(dtr.Item(strSQL), KYS_RTN_NORMAL) <> 0 Then
+            If CnvCInt(dtr.Item(strSQL), 0) <> 0 Then
                 intNewKbn = 1
             Else
                 intNewKbn = 0
@@ -420,9 +416,9 @@ Public Class CkySetNewYm
                     Do
                         strSQL = String.Format("年月{0}", intStartTukisu)
 
-                        intKyuyoTuki = CnvCInt(dtr.Item(strSQL), KYS_RTN_NORMAL)
+                        intKyuyoTuki = CnvCInt(dtr.Item(strSQL), 0)
 
-                        If intKyuyoTuki <> KYS_RTN_NORMAL Then
+                        If intKyuyoTuki <> 0 Then
                             Exit Do
                         End If
 
@@ -444,9 +440,9 @@ Public Class CkySetNewYm
                     Do
                         strSQL = String.Format("年月{0}", intStartTukisu)
 
-                        intKyuyoTuki = CnvCInt(dtr.Item(strSQL), KYS_RTN_NORMAL)
+                        intKyuyoTuki = CnvCInt(dtr.Item(strSQL), 0)
 
-                        If intKyuyoTuki <> KYS_RTN_NORMAL Then
+                        If intKyuyoTuki <> 0 Then
                             Exit Do
                         End If
 
@@ -463,10 +459,10 @@ Public Class CkySetNewYm
 
             For Each dtr As DataRow In dtbSF001.Rows
                 strSQL = String.Format("年月{0}", intStartTukisu)
-                intLastShoriYm = CnvCInt(dtr.Item(strSQL), KYS_RTN_NORMAL)
+                intLastShoriYm = CnvCInt(dtr.Item(strSQL), 0)
 
                 strSQL = String.Format("支給年月日{0}", intStartTukisu)
-                intLastShikyuYmd = CnvCInt(dtr.Item(strSQL), KYS_RTN_NORMAL)
+                intLastShikyuYmd = CnvCInt(dtr.Item(strSQL), 0)
             Next
 
             ' With no earlier processing month there is nothing to base a proposal on.
@@ -482,7 +478,7 @@ Public Class CkySetNewYm
         intKijyunDay = 0
         ' A new monthly period proposes the month after the last one. A new bonus period proposes
         ' 0, so the user must enter it. An existing period keeps its stored month.
-        If intNewKbn = KYS_RTN_NORMAL Then
+        If intNewKbn = 0 Then
 
             If intShoKyuKbn = 1 Then
                 If intLastShoriYm Mod 100 = 12 Then
@@ -493,14 +489,14 @@ Public Class CkySetNewYm
                     intZenKlkYm = intLastShoriYm + 1
                 End If
             Else
-                intZenKlkYm = KYS_RTN_NORMAL
+                intZenKlkYm = 0
             End If
         Else
 
             For Each dtr As DataRow In dtbSF001.Rows
 
                 strSQL = String.Format("年月{0}", f_intSyoriTuki)
-                intZenKlkYm = CnvCInt(dtr.Item(strSQL), KYS_RTN_NORMAL)
+                intZenKlkYm = CnvCInt(dtr.Item(strSQL), 0)
             Next
 
         End If
@@ -518,7 +514,7 @@ Public Class CkySetNewYm
         ' This reads the work-report period, previous salary month, base days and closing day of
         ' period intStartTukisu. It returns 0 when found, 1 when no row exists, and -1 on error.
         intRet = Get_SF010(intStartTukisu, intLastNipoSYmd, intLastNipoEYmd, intZengetuKyuyo, intKijyunDay)
-        If intRet = 0 Then
+        If intRet = KYS_RTN_NORMAL Then
 
             If intLastNipoSYmd <> 0 Then
                 GetMonthLater(intLastNipoSYmd, m_clsMain.NippoStYmd)
@@ -536,13 +532,13 @@ Public Class CkySetNewYm
 
             ' A new period copies the previous base days. An existing period keeps its own loaded
             ' value and remembers it.
-            If intNewKbn = KYS_RTN_NORMAL Then
+            If intNewKbn = 0 Then
                 m_clsMain.KijyunDay = intKijyunDay
             Else
                 intKijyunDay = m_clsMain.KijyunDay
             End If
 
-        ElseIf intRet = 1 Then
+        ElseIf intRet = KYS_RTN_NODATA Then
 
             m_clsMain.NippoStYmd = 0
             m_clsMain.NippoEdYmd = 0
@@ -569,7 +565,7 @@ Public Class CkySetNewYm
         End If
 
         ' Recreate and delete only make sense for a period whose history already exists.
-        If intNewKbn = KYS_RTN_NORMAL Then
+        If intNewKbn = 0 Then
             btnRecreate.IsEnabled = False
             btnDelete.IsEnabled = False
         Else
@@ -632,7 +628,7 @@ LOOP_EXIT:
 
             '前回計算年月の取得
             strSQL = String.Format("SELECT 賞与税計算用前回給与月数 FROM SF010 WHERE 会社コード = {0} AND 処理月数 = {1}", f_intCompCode, f_intSyoriTuki)
-            intRet = CkrFunc.CnvCInt(f_clsConKyu.ExecuteScaler(strSQL), KYS_RTN_NORMAL)
+            intRet = CkrFunc.CnvCInt(f_clsConKyu.ExecuteScaler(strSQL), 0)
 
             If intRet <> 0 Then
 
@@ -678,7 +674,7 @@ LOOP_EXIT:
             dtbData = f_clsConKyu.GetDataTable(strSQL)
 
             'データの存在チェック
-            If dtbData.Rows.Count = KYS_RTN_NORMAL Then
+            If dtbData.Rows.Count = 0 Then
 
                 Return KYS_RTN_ERROR
             End If
@@ -687,23 +683,23 @@ LOOP_EXIT:
             For Each dtr As DataRow In dtbData.Rows
 
                 ' A zero pay date means the period has not been created yet.
-                intSakuseiYmd = CnvCInt(dtr.Item("支給年月日"), KYS_RTN_NORMAL)
+                intSakuseiYmd = CnvCInt(dtr.Item("支給年月日"), 0)
                 If intSakuseiYmd = 0 Then
                     intNewKbn = 0
-                    intRetZenKlkYm = 1
+                    intRetZenKlkYm = KYS_RTN_NODATA
                 Else
                     intNewKbn = 1
-                    intRetZenKlkYm = 0
+                    intRetZenKlkYm = KYS_RTN_NORMAL
                 End If
 
                 '明細の表示
                 m_clsMain = New ClsSetNewYmMain(dtr)
 
                 '前回給月年月設定
-                If CnvCInt(dtr.Item("支給年月日"), KYS_RTN_NORMAL) <> 0 Then
+                If CnvCInt(dtr.Item("支給年月日"), 0) <> 0 Then
                     ' 前回給与年月 is yyyymm, so day 1 is added for era display. For example, 202403
                     ' becomes 20240301.
-                    m_clsMain.ZenYm = CnvCInt(dtr.Item("前回給与年月"), KYS_RTN_NORMAL) * 100 + 1
+                    m_clsMain.ZenYm = CnvCInt(dtr.Item("前回給与年月"), 0) * 100 + 1
                     xtxtZenTukiYm.Value = CkrFunc.ConvertDate.convertEra(m_clsMain.ZenYm, ENM_GNEGO_CONV.ENM_EraNameAndTheYearOfTheEra, f_clsConCom)
                 Else
                     xtxtZenTukiYm.Value = ""
@@ -712,7 +708,7 @@ LOOP_EXIT:
                 ' The year and month-day parts are joined into yyyymmdd, so 2024 and 315 give
                 ' 20240315.
                 intSakuseiYmd = m_clsMain.SakuseiY * 10000 + m_clsMain.SakuseiMd
-                If intSakuseiYmd <> KYS_RTN_NORMAL Then
+                If intSakuseiYmd <> 0 Then
                     xtxtSakuseiYmd.Value = CkrFunc.ConvertDate.convertEra(intSakuseiYmd, ENM_GNEGO_CONV.ENM_EraNameAndTheYear, f_clsConCom)
                 Else
                     If intNewKbn = 0 Then
@@ -763,7 +759,7 @@ LOOP_EXIT:
 
         ' The base day count is stored times 100 as an integer, so 21.5 days is written as 2150.
         ' Get_SF010 divides by 100 when reading it back.
-        intKijyunDay = CkrFunc.CnvCInt(m_clsMain.KijyunDay * 100, KYS_RTN_NORMAL)
+        intKijyunDay = CkrFunc.CnvCInt(m_clsMain.KijyunDay * 100, 0)
 
         Try
             f_clsConKyu.Open()
@@ -775,7 +771,7 @@ LOOP_EXIT:
             '履歴ファイルの削除
             If f_intKbn = 1 Then
                 intRet = KysDb.DelRireki(f_clsConKyu, 2, intShoKyuKbn, f_intCompCode, f_intSyoriTuki)
-                If intRet = -1 Then
+                If intRet = KYS_RTN_ERROR Then
                     f_clsConKyu.RollbackTransaction()
 
                     Return KYS_RTN_ERROR
@@ -785,7 +781,7 @@ LOOP_EXIT:
             End If
 
             '履歴ファイルの追加
-            If intNewKbn = KYS_RTN_NORMAL Then
+            If intNewKbn = 0 Then
 
                 ' SetRireki2's last argument is the previous period. Bonus periods use the month
                 ' the user selected, and monthly periods use the period before.
@@ -802,7 +798,7 @@ LOOP_EXIT:
 
                     ' A result of 2 means the history record already exists. Nothing is written,
                     ' but the caller still closes the dialog as confirmed.
-                    If intRet = -1 Then
+                    If intRet = KYS_RTN_ERROR Then
                         f_clsConKyu.RollbackTransaction()
 
                         Return KYS_RTN_ERROR
@@ -836,17 +832,17 @@ LOOP_EXIT:
                     ' check aborts the whole update.
                     Dim intMaeTuki As Integer = 0
                     intRet = KysDb.CheckRirekiKaisha(f_clsConKyu, f_intCompCode, 20)
-                    If intRet = 0 Then
+                    If intRet = KYS_RTN_NORMAL Then
                         intMaeTuki = 20
 
-                    ElseIf intRet = 1 Then
+                    ElseIf intRet = KYS_RTN_NODATA Then
 
-                        For intShoriTuki = 13 To KYS_RTN_NORMAL Step -1
+                        For intShoriTuki = 13 To 0 Step -1
 
                             intRet = KysDb.CheckRirekiKaisha(f_clsConKyu, f_intCompCode, intShoriTuki)
-                            If intRet = -1 Then
+                            If intRet = KYS_RTN_ERROR Then
                                 intMaeTuki = -1
-                            ElseIf intRet = 0 Then
+                            ElseIf intRet = KYS_RTN_NORMAL Then
                                 intMaeTuki = intShoriTuki
                             End If
                             If intMaeTuki <> 0 Then
@@ -867,7 +863,7 @@ LOOP_EXIT:
                                                        m_clsMain.NippoStYmd, m_clsMain.NippoEdYmd, intMaeTuki)
                     End If
 
-                    If intRet = -1 Then
+                    If intRet = KYS_RTN_ERROR Then
                         f_clsConKyu.RollbackTransaction()
 
                         Return KYS_RTN_ERROR
@@ -973,7 +969,7 @@ LOOP_EXIT:
 
             '履歴ファイルの削除
             intRet = KysDb.DelRireki(f_clsConKyu, 1, intShoKyuKbn, f_intCompCode, f_intSyoriTuki)
-            If intRet = -1 Then
+            If intRet = KYS_RTN_ERROR Then
                 f_clsConKyu.RollbackTransaction()
 
                 Return KYS_RTN_ERROR
@@ -1095,7 +1091,7 @@ LOOP_EXIT:
         Dim intEndNisu As Integer
 
         '処理年月
-        If m_clsMain.SyoriYm = KYS_RTN_NORMAL Then
+        If m_clsMain.SyoriYm = 0 Then
 
             CkrMessage.ShowInfomation("処理年月が未入力です。")
 
@@ -1105,7 +1101,7 @@ LOOP_EXIT:
         End If
 
         '支給年月日（自）
-        If m_clsMain.SikyuYmd = KYS_RTN_NORMAL Then
+        If m_clsMain.SikyuYmd = 0 Then
 
             CkrMessage.ShowInfomation("支給年月日が未入力です。")
 
@@ -1118,7 +1114,7 @@ LOOP_EXIT:
         If intShoKyuKbn = 1 Then
 
             '作業日報期間(開始)
-            If m_clsMain.NippoStYmd = KYS_RTN_NORMAL Then
+            If m_clsMain.NippoStYmd = 0 Then
 
                 CkrMessage.ShowInfomation("入力された作業日報期間（開始）が不正です。")
 
@@ -1128,7 +1124,7 @@ LOOP_EXIT:
             End If
 
             '作業日報期間(終了)
-            If m_clsMain.NippoEdYmd = KYS_RTN_NORMAL Then
+            If m_clsMain.NippoEdYmd = 0 Then
 
                 CkrMessage.ShowInfomation("入力された作業日報期間（終了）が不正です。")
 
@@ -1138,7 +1134,7 @@ LOOP_EXIT:
             End If
 
             ' The base day count is rounded up before the range check, so 21.5 is checked as 22.
-            intBaseDay = CnvCInt(Math.Ceiling(m_clsMain.KijyunDay), KYS_RTN_NORMAL)
+            intBaseDay = CnvCInt(Math.Ceiling(m_clsMain.KijyunDay), 0)
             intStartYear = m_clsMain.NippoStYmd \ 10000
             intStartMon = (m_clsMain.NippoStYmd Mod 10000) \ 100
             intStartDay = m_clsMain.NippoStYmd Mod 100
@@ -1190,7 +1186,7 @@ LOOP_EXIT:
         Else
 
             '前回給月年月
-            If m_clsMain.ZenTuki = KYS_RTN_NORMAL Then
+            If m_clsMain.ZenTuki = 0 Then
 
                 CkrMessage.ShowInfomation(KYS_MSG_ZENKYUTUKIINVALID)
 
@@ -1234,7 +1230,7 @@ LOOP_EXIT:
             dtbSF001 = f_clsConKyu.GetTableSchema(strSql, True)
 
             'データの存在チェック
-            If dtbSF001.Rows.Count <= KYS_RTN_NORMAL Then
+            If dtbSF001.Rows.Count <= 0 Then
 
                 Return KYS_RTN_NODATA
             End If
@@ -1277,7 +1273,7 @@ LOOP_EXIT:
         ' AddMonths clamps to the last valid day, so 20240131 becomes 20240229.
         dteData2 = dteData.AddMonths(1)
         strDate = dteData2.ToString("yyyyMMdd")
-        intYmdZ = CnvCInt(strDate, KYS_RTN_NORMAL)
+        intYmdZ = CnvCInt(strDate, 0)
         ' When the work-report closing day is 31, the result moves to the month's last day, except
         ' for dates on the 1st, which stay on the 1st. For example, 20240430 becomes 20240530 and
         ' then 20240531.
@@ -1332,21 +1328,21 @@ LOOP_EXIT:
 
 
             ' If more than one row is returned, the last row's values are kept.
-            If dtbData.Rows.Count > KYS_RTN_NORMAL Then
+            If dtbData.Rows.Count > 0 Then
 
                 For Each dtr As DataRow In dtbData.Rows
                     '年月の取得
 
-                    intNippoStYmd = CnvCInt(dtr.Item("作業日報期間開始"), KYS_RTN_NORMAL)
+                    intNippoStYmd = CnvCInt(dtr.Item("作業日報期間開始"), 0)
 
-                    intNippoEdYmd = CnvCInt(dtr.Item("作業日報期間終了"), KYS_RTN_NORMAL)
+                    intNippoEdYmd = CnvCInt(dtr.Item("作業日報期間終了"), 0)
 
-                    intZengetuKyuyo = CnvCInt(dtr.Item("賞与税計算用前回給与月数"), KYS_RTN_NORMAL)
+                    intZengetuKyuyo = CnvCInt(dtr.Item("賞与税計算用前回給与月数"), 0)
 
                     ' The stored value is hundredths of a day, so 2150 gives 21.5.
-                    intKijyunDay = CkrFunc.CnvCDec(CnvCInt(dtr.Item("月基準日数"), KYS_RTN_NORMAL) / 100D, KYS_RTN_NORMAL)
+                    intKijyunDay = CkrFunc.CnvCDec(CnvCInt(dtr.Item("月基準日数"), 0) / 100D, 0)
 
-                    intNippouSime = CnvCInt(dtr.Item("作業日報締日"), KYS_RTN_NORMAL)
+                    intNippouSime = CnvCInt(dtr.Item("作業日報締日"), 0)
 
                 Next
             Else
