@@ -562,7 +562,7 @@ Partial Public Class CkyGetYmJidoSiwake
 
 
                         ' 表示用処理年月（和暦）
-                        objItem.YmDsp = CkrCmnFunc.GetKyuyoShoriYM(False, ym, 0)
+                        objItem.YmDsp = CkrCmnFunc.GetKyuyoShoriYM(False, ym, CkrCmnFunc.ENM_MAKESHORIYM_MODE.Normal)
                         ' The first matching Case wins, so the order matters. "Is < 34" only
                         ' receives what the earlier cases let through: 19 and 21–33 from this
                         ' query. Likewise, "Is < 54" receives 41–53.

@@ -141,7 +141,7 @@ Partial Public Class CkyGetYmKeisan
         End Set
     End Property
 
-    Public Sub New(ByVal CompCd As Integer, ByVal ShoriMonth As Integer, Optional ByVal ShoriKbn As Integer = 3)
+    Public Sub New(ByVal CompCd As Integer, ByVal ShoriMonth As Integer, Optional ByVal ShoriKbn As Integer = ENM_SHORI_KBN.ShoriAll)
 
         InitializeComponent()
 
@@ -289,7 +289,7 @@ Partial Public Class CkyGetYmKeisan
                     Me.IsFirstDay = frmNewYm.p_intNipoSYmd
                     Me.IsLastDay = frmNewYm.p_intNipoEYmd
                     Me.IsPayDay = frmNewYm.p_intShikyuYmd
-                    Me.IsDspYm = CkrCmnFunc.GetKyuyoShoriYM(False, Me.IsShoriMonth, 0)
+                    Me.IsDspYm = CkrCmnFunc.GetKyuyoShoriYM(False, Me.IsShoriMonth, CkrCmnFunc.ENM_MAKESHORIYM_MODE.Normal)
 
                     DialogResult = True
 
@@ -342,7 +342,7 @@ Partial Public Class CkyGetYmKeisan
                 Me.IsLastDay = frmNewYm.p_intNipoEYmd
                 Me.IsPayDay = frmNewYm.p_intShikyuYmd
                 Me.IsKijyunDay = frmNewYm.p_intKijyunDay
-                Me.IsDspYm = CkrCmnFunc.GetKyuyoShoriYM(False, Me.IsShoriMonth, 0)
+                Me.IsDspYm = CkrCmnFunc.GetKyuyoShoriYM(False, Me.IsShoriMonth, CkrCmnFunc.ENM_MAKESHORIYM_MODE.Normal)
                 DialogResult = True
 
             Else
@@ -453,31 +453,31 @@ Partial Public Class CkyGetYmKeisan
                         objCols.Ym = CnvCInt(dtrData(strColumnYm), 0)
                         ' YmDsp is compared with 未処理 elsewhere to tell stored periods from new
                         ' ones.
-                        objCols.YmDsp = CkrCmnFunc.GetKyuyoShoriYM(False, ShoriCode, 0)
+                        objCols.YmDsp = CkrCmnFunc.GetKyuyoShoriYM(False, ShoriCode, CkrCmnFunc.ENM_MAKESHORIYM_MODE.Normal)
 
                         ' The order of these cases matters. Each Is < test only catches what the
-                        ' earlier cases let through, so 19 and 21 to 33 give 3, and 39 and 41 to
-                        ' 53 give 4. A code matching no case keeps the Mode left from the previous
-                        ' row.
+                        ' earlier cases let through, so 19 and 21 to 33 give Shoyo, and 39 and 41
+                        ' to 53 give Suitei. A code matching no case keeps the Mode left from the
+                        ' previous row.
                         Select Case ShoriCode
                             Case Is < 14
-                                Mode = 0
+                                Mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.Normal
                             Case 14 To 18
-                                Mode = 5
+                                Mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.Daikou
                             Case 20
-                                Mode = 9
+                                Mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.Nen
                             Case Is < 34
-                                Mode = 3
+                                Mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.Shoyo
                             Case 34 To 38
-                                Mode = 7
+                                Mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.Shoyo_Daikou
                             Case 40
-                                Mode = 10
+                                Mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.Shoyo_Nen
                             Case Is < 54
-                                Mode = 4
+                                Mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.Suitei
                             Case 54 To 58
-                                Mode = 8
+                                Mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.Suitei_Daikou
                             Case 60
-                                Mode = 11
+                                Mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.Suitei_Nen
                         End Select
                         objCols.YmDsp2 = CkrCmnFunc.MakeShoriYmStringKy(ShoriCode, 0, Mode)
 

@@ -64,7 +64,7 @@ Partial Public Class CkyGetYmNippo
     '---------------------------
     '画面クラスコンストラクタ
     '---------------------------
-    Public Sub New(ByVal CompCd As Integer, ByVal ShoriMonth As Integer, Optional ShoriKbn As Integer = 3)
+    Public Sub New(ByVal CompCd As Integer, ByVal ShoriMonth As Integer, Optional ShoriKbn As Integer = ENM_SHORI_KBN.ShoriAll)
 
         InitializeComponent()
 
@@ -74,13 +74,11 @@ Partial Public Class CkyGetYmNippo
         f_clsConKyu = New COMLIBRARY.DataConnection(CKRBASELIBRARY.CKRConnectionInfo.ConnectionStringKyu)
 
         Try
-            ' The default 3 for ShoriKbn matches ENM_SHORI_KBN.ShoriAll.
             IsShoriKbn = ShoriKbn
             IsCompCd = CompCd
             IsShoriMonth = ShoriMonth
             xtxtTitle.Content = "処理対象年月を選択してください"
-            ' 1 matches ENM_NENDO_KBN.HonNen.
-            IsShoriNendo = 1
+            IsShoriNendo = ENM_NENDO_KBN.HonNen
             ' Exceptions from loading are shown here, and the window still opens without data.
             SetDataBinding()
         Catch ex As Exception

@@ -87,8 +87,7 @@ Partial Public Class CkyGetZengetuKazei
         f_clsConKyu = New COMLIBRARY.DataConnection(CKRBASELIBRARY.CKRConnectionInfo.ConnectionStringKyu)
 
         Try
-            ' 1 is ENM_SHORI_KBN.Kyuyo.
-            IsShoriKbn = 1
+            IsShoriKbn = ENM_SHORI_KBN.Kyuyo
 
             IsCompCd = CompCd
             IsShoriMonth = ShoriMonth
@@ -97,14 +96,13 @@ Partial Public Class CkyGetZengetuKazei
             Me.xtxtTitle.Content = "前月給与計算月を選択してください"
 
             ' Process months up to 20 map to the current year, 21 to 40 to the previous year, and
-            ' above 40 to the year before. The results 1, 2 and 3 match ENM_NENDO_KBN, so 25
-            ' selects ZenNen.
+            ' above 40 to the year before, so 25 selects ZenNen.
             If IsShoriMonth <= 20 Then
-                IsShoriNendo = 1
+                IsShoriNendo = ENM_NENDO_KBN.HonNen
             ElseIf IsShoriMonth >= 21 AndAlso IsShoriMonth <= 40 Then
-                IsShoriNendo = 2
+                IsShoriNendo = ENM_NENDO_KBN.ZenNen
             Else
-                IsShoriNendo = 3
+                IsShoriNendo = ENM_NENDO_KBN.ZenZenNen
             End If
 
             '年度区分ラジオボタン設定
