@@ -91,10 +91,10 @@ Partial Public Class CkyGetYm
                 End If
 
                 'ラジオボタン表示
-                Call CKRBASELIBRARY.CkrFunc.IsCheckedEnumValue(Me.docNendo, GetType(ENM_NENDO_KBN), CInt(Me.IsShoriNendo))
+                Call CKRBASELIBRARY.CkrFunc.IsCheckedEnumValue(Me.docNendo, GetType(ENM_NENDO_KBN), Me.IsShoriNendo)
                 ' The CkyConst values are passed as values of ENM_NENDO_KBN and ENM_SHORI_KBN, so
                 ' those constants must keep the same numbers as the enums.
-                Call CKRBASELIBRARY.CkrFunc.IsCheckedEnumValue(Me.docShori, GetType(ENM_SHORI_KBN), CInt(Me.IsShoriKbn))
+                Call CKRBASELIBRARY.CkrFunc.IsCheckedEnumValue(Me.docShori, GetType(ENM_SHORI_KBN), Me.IsShoriKbn)
 
                 'データバインディング
                 SetDataBinding()
@@ -180,7 +180,6 @@ Partial Public Class CkyGetYm
         Dim sbSelect As New System.Text.StringBuilder()
         Dim strWhere As String = ""
         Dim nShoriMonth As Integer
-        Dim strDsp As String
         Dim YmCol As String
         Dim ymd As CKRBASELIBRARY.CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY
 
@@ -236,7 +235,7 @@ Partial Public Class CkyGetYm
             .AppendLine("LEFT JOIN SF001 ON SF010.会社コード = SF001.会社コード ")
             ' The company code is inserted as an integer, and the range comes only from the fixed
             ' strings above.
-            .AppendFormat(" WHERE SF010.会社コード={0} AND ({1})", CStr(IsCompCd), strWhere)
+            .AppendFormat(" WHERE SF010.会社コード={0} AND ({1})", IsCompCd, strWhere)
             .AppendLine("ORDER BY 処理月数")
         End With
 
@@ -255,20 +254,18 @@ Partial Public Class CkyGetYm
                             ' the 空き column, because no 支給年月日 column with that number is read for
                             ' them.
                             Case 20, 40, 60
-                                strDsp = String.Format("年度{0}", nShoriMonth)
                                 YmCol = String.Format("空き{0}", nShoriMonth)
 
                             Case Else
-                                strDsp = String.Format("年月{0}", nShoriMonth)
                                 YmCol = String.Format("支給年月日{0}", nShoriMonth)
 
                         End Select
                         ' グリッドに追加
                         Dim gdd As New GridDataItems With {
                             .Ym = nShoriMonth,
-                            .PayDay = CInt(CKRBASELIBRARY.CkrFunc.CnvCInt(myReader(YmCol), 0)),
-                            .FirstDay = CInt(CKRBASELIBRARY.CkrFunc.CnvCInt(myReader("作業日報期間開始"), 0)),
-                            .LastDay = CInt(CKRBASELIBRARY.CkrFunc.CnvCInt(myReader("作業日報期間終了"), 0))
+                            .PayDay = CKRBASELIBRARY.CkrFunc.CnvCInt(myReader(YmCol), 0),
+                            .FirstDay = CKRBASELIBRARY.CkrFunc.CnvCInt(myReader("作業日報期間開始"), 0),
+                            .LastDay = CKRBASELIBRARY.CkrFunc.CnvCInt(myReader("作業日報期間終了"), 0)
                         }
                         gdd.YmDsp = CKRBASELIBRARY.CkrCmnFunc.GetKyuyoShoriYM(False, nShoriMonth, CKRBASELIBRARY.CkrCmnFunc.ENM_MAKESHORIYM_MODE.YM_GENGO)
                         Select Case nShoriMonth

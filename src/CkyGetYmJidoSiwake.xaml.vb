@@ -488,7 +488,6 @@ Partial Public Class CkyGetYmJidoSiwake
         Dim selectSql As New StringBuilder
         Dim strywhere As String = ""
         Dim ym As Integer
-        Dim startDayData As String
         Dim shimeDayData As String
         Dim keta1 As CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY
         Dim objItem As GridDataItems
@@ -540,10 +539,8 @@ Partial Public Class CkyGetYmJidoSiwake
                         ' "支給年月日21". If no column has that name, the reader indexer throws.
                         Select Case ym
                             Case 20, 40, 60
-                                startDayData = String.Format("年度{0}", ym)
                                 shimeDayData = String.Format("空き{0}", ym)
                             Case Else
-                                startDayData = String.Format("年月{0}", ym)
                                 shimeDayData = String.Format("支給年月日{0}", ym)
                         End Select
 

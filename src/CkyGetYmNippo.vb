@@ -260,7 +260,6 @@ Partial Public Class CkyGetYmNippo
         Dim where As String = ""
 
         '-- グリッド用 --
-        Dim strWorkNendo As String
         Dim strWorkPayDay As String
         Dim intNendo As Integer
         Dim enmMode As CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY
@@ -290,10 +289,8 @@ Partial Public Class CkyGetYmNippo
                     intNendo = CkrFunc.CnvCInt(objdrReader("処理月数"))
                     Select Case intNendo
                         Case 20, 40, 60
-                            strWorkNendo = String.Format("年度{0}", intNendo)
                             strWorkPayDay = String.Format("空き{0}", intNendo)
                         Case Else
-                            strWorkNendo = String.Format("年月{0}", intNendo)
                             strWorkPayDay = String.Format("支給年月日{0}", intNendo)
                     End Select
 

@@ -339,17 +339,12 @@ Partial Public Class CkyGetZengetuKazei
         If Me.IsShoriMonth > 0 Then
             Dim blnHit As Boolean = False
 
-            ' This is the last index, so an empty grid gives -1 and the loop does not run.
-            Dim recordCount As Integer = xdgdDialog.Records.Count - 1
-
-            For inti As Integer = 0 To recordCount
+            For inti As Integer = 0 To xdgdDialog.Records.Count - 1
 
                 Dim rowData As DataRecord = Me.xdgdDialog.Records(inti)
                 If CkrFunc.CnvCInt(rowData.Cells("ShoriMonth").Value).Equals(Me.IsShoriMonth) Then
 
-                    Dim selRecord As DataRecord = Me.xdgdDialog.Records(inti)
-
-                    Me.xdgdDialog.ActiveRecord = selRecord
+                    Me.xdgdDialog.ActiveRecord = rowData
 
                     Me.xdgdDialog.Records(inti).IsActive = True
 

@@ -307,7 +307,6 @@ Public Class CkySetNewYm
     ''' <remarks>
     ''' </remarks>
     Private Sub xbtnMasterDlg_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
-        Dim blnFlg As Boolean = True
         Try
             Dim btnSender As Button = TryCast(sender, Button)
             If IsNothing(btnSender) Then
@@ -315,7 +314,7 @@ Public Class CkySetNewYm
             End If
 
             ' Only the previous-month button opens the selector.
-            If blnFlg = btnSender.Equals(btnMonth) Then
+            If btnSender.Equals(btnMonth) Then
                 ShowZenTukiDialog()
             End If
 

@@ -297,7 +297,6 @@ Public Class CkyGetYmNencho
                         ' Selects the SF001 column for this month, for example 年度40 when
                         ' ShoriMonth is 40.
                         strYM = String.Format("年度{0}", ShoriMonth)
-                        Dim dspYM = String.Format("空き{0}", ShoriMonth)
 
                         '任意月の年月を取得
                         objData = New GridDataItems With {
