@@ -180,7 +180,7 @@ Partial Public Class CkyGetYm
         Dim sbSelect As New System.Text.StringBuilder()
         Dim strWhere As String = ""
         Dim nShoriMonth As Integer
-        Dim YmCol As String
+        Dim PayDayCol As String
         Dim ymd As CKRBASELIBRARY.CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY
 
         Dim lstGridDataitems As New System.Collections.ObjectModel.ObservableCollection(Of GridDataItems)
@@ -254,16 +254,16 @@ Partial Public Class CkyGetYm
                             ' the 空き column, because no 支給年月日 column with that number is read for
                             ' them.
                             Case 20, 40, 60
-                                YmCol = String.Format("空き{0}", nShoriMonth)
+                                PayDayCol = String.Format("空き{0}", nShoriMonth)
 
                             Case Else
-                                YmCol = String.Format("支給年月日{0}", nShoriMonth)
+                                PayDayCol = String.Format("支給年月日{0}", nShoriMonth)
 
                         End Select
                         ' グリッドに追加
                         Dim gdd As New GridDataItems With {
                             .Ym = nShoriMonth,
-                            .PayDay = CKRBASELIBRARY.CkrFunc.CnvCInt(myReader(YmCol), 0),
+                            .PayDay = CKRBASELIBRARY.CkrFunc.CnvCInt(myReader(PayDayCol), 0),
                             .FirstDay = CKRBASELIBRARY.CkrFunc.CnvCInt(myReader("作業日報期間開始"), 0),
                             .LastDay = CKRBASELIBRARY.CkrFunc.CnvCInt(myReader("作業日報期間終了"), 0)
                         }

@@ -488,8 +488,8 @@ Partial Public Class CkyGetYmJidoSiwake
         Dim selectSql As New StringBuilder
         Dim strywhere As String = ""
         Dim ym As Integer
-        Dim shimeDayData As String
-        Dim keta1 As CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY
+        Dim payDayColumn As String
+        Dim mode As CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY
         Dim objItem As GridDataItems
         Dim lstItems As New ObservableCollection(Of GridDataItems)
 
@@ -539,9 +539,9 @@ Partial Public Class CkyGetYmJidoSiwake
                         ' "支給年月日21". If no column has that name, the reader indexer throws.
                         Select Case ym
                             Case 20, 40, 60
-                                shimeDayData = String.Format("空き{0}", ym)
+                                payDayColumn = String.Format("空き{0}", ym)
                             Case Else
-                                shimeDayData = String.Format("支給年月日{0}", ym)
+                                payDayColumn = String.Format("支給年月日{0}", ym)
                         End Select
 
                         objItem = New GridDataItems()
@@ -549,7 +549,7 @@ Partial Public Class CkyGetYmJidoSiwake
                         ' 処理月数
                         objItem.Ym = ym
 
-                        objItem.PayDay = CkrFunc.CnvCInt(dataReader(shimeDayData), 0)
+                        objItem.PayDay = CkrFunc.CnvCInt(dataReader(payDayColumn), 0)
                         ' 処理対象期間開始
                         objItem.FirstDay = CkrFunc.CnvCInt(dataReader("作業日報期間開始"), 0)
                         ' 処理対象期間終了
@@ -565,29 +565,29 @@ Partial Public Class CkyGetYmJidoSiwake
                         ' query. Likewise, "Is < 54" receives 41–53.
                         Select Case ym
                             Case Is < 14
-                                keta1 = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowNenUp
+                                mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowNenUp
                             Case 14 To 18
-                                keta1 = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowNenRoman
+                                mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowNenRoman
                             Case 20
-                                keta1 = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowNenDsp
+                                mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowNenDsp
 
                             Case Is < 34
-                                keta1 = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowGeppouUp
+                                mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowGeppouUp
                             Case 34 To 38
-                                keta1 = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowGeppouRoman
+                                mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowGeppouRoman
                             Case 40
-                                keta1 = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowNenDspZ
+                                mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowNenDspZ
 
                             Case Is < 54
-                                keta1 = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowSuppouUp
+                                mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowSuppouUp
                             Case 54 To 58
-                                keta1 = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowSuppouRoman
+                                mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowSuppouRoman
                             Case 60
-                                keta1 = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowNenDspZZ
+                                mode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.ShowNenDspZZ
                         End Select
                         ' The second display label is formatted according to the mode chosen
                         ' above.
-                        objItem.YmDsp2 = CkrCmnFunc.MakeShoriYmStringKy(ym, 0, keta1)
+                        objItem.YmDsp2 = CkrCmnFunc.MakeShoriYmStringKy(ym, 0, mode)
 
                         objItem.PayDayDsp = CkrCmnFunc.MakeShoriYmdStringKy(objItem.PayDay)
                         objItem.FirstDayDsp = CkrCmnFunc.MakeShoriYmdStringKy(objItem.FirstDay)

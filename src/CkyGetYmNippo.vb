@@ -261,7 +261,7 @@ Partial Public Class CkyGetYmNippo
 
         '-- グリッド用 --
         Dim strWorkPayDay As String
-        Dim intNendo As Integer
+        Dim intShoriMonth As Integer
         Dim enmMode As CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY
 
         Dim obj As New System.Collections.ObjectModel.ObservableCollection(Of GridDataItems)
@@ -286,23 +286,23 @@ Partial Public Class CkyGetYmNippo
             If objdrReader.HasRows = True Then
                 While objdrReader.Read
 
-                    intNendo = CkrFunc.CnvCInt(objdrReader("処理月数"))
-                    Select Case intNendo
+                    intShoriMonth = CkrFunc.CnvCInt(objdrReader("処理月数"))
+                    Select Case intShoriMonth
                         Case 20, 40, 60
-                            strWorkPayDay = String.Format("空き{0}", intNendo)
+                            strWorkPayDay = String.Format("空き{0}", intShoriMonth)
                         Case Else
-                            strWorkPayDay = String.Format("支給年月日{0}", intNendo)
+                            strWorkPayDay = String.Format("支給年月日{0}", intShoriMonth)
                     End Select
 
                     Dim NewItem As New GridDataItems With {
-                                        .Ym = intNendo,
+                                        .Ym = intShoriMonth,
                                         .PayDay = CkrFunc.CnvCInt(objdrReader(strWorkPayDay)),
                                         .FirstDay = CkrFunc.CnvCInt(objdrReader("作業日報期間開始")),
                                         .LastDay = CkrFunc.CnvCInt(objdrReader("作業日報期間終了"))
                                         }
-                    NewItem.YmDsp2 = CkrCmnFunc.GetKyuyoShoriYM(False, intNendo)
+                    NewItem.YmDsp2 = CkrCmnFunc.GetKyuyoShoriYM(False, intShoriMonth)
                     'モードの取得
-                    Select Case intNendo
+                    Select Case intShoriMonth
                         Case Is < 14
                             enmMode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.Normal
                         Case 14 To 18
@@ -324,8 +324,8 @@ Partial Public Class CkyGetYmNippo
                         Case 60
                             enmMode = CkrCmnFunc.ENM_MAKESHORIYM_MODE_KY.Suitei_Nen
                     End Select
-                    NewItem.YmDsp = CkrCmnFunc.MakeShoriYmStringKy(intNendo, False, enmMode)
-                    Select Case intNendo
+                    NewItem.YmDsp = CkrCmnFunc.MakeShoriYmStringKy(intShoriMonth, False, enmMode)
+                    Select Case intShoriMonth
                         Case 20, 40, 60
                             NewItem.PayDayDsp = ""
                             NewItem.FirstDayDsp = ""
@@ -339,9 +339,9 @@ Partial Public Class CkyGetYmNippo
                     obj.Add(NewItem)
                 End While
                 '13月未満なら次月の未処理データを追加
-                If intNendo < 13 Then
-                    ' Runs exactly once, for intNendo + 1.
-                    For j As Integer = intNendo + 1 To intNendo + 1
+                If intShoriMonth < 13 Then
+                    ' Runs exactly once, for intShoriMonth + 1.
+                    For j As Integer = intShoriMonth + 1 To intShoriMonth + 1
                         Dim NewItem As New GridDataItems With {
                                             .Ym = j,
                                             .PayDay = 0,

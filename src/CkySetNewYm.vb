@@ -136,15 +136,15 @@ Public Class CkySetNewYm
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub ShowZenTukiDialog()
-        Dim FlgMaster As New CkyGetZengetuKazei(f_intCompCode, f_intSyoriTuki)
+        Dim dlgZenTuki As New CkyGetZengetuKazei(f_intCompCode, f_intSyoriTuki)
 
         ' ShowDialog returns a nullable Boolean. Nothing and False both leave the data unchanged.
-        If FlgMaster.ShowDialog Then
+        If dlgZenTuki.ShowDialog Then
             'データの更新
-            m_clsMain.ZenTuki = FlgMaster.IsShoriMonth
+            m_clsMain.ZenTuki = dlgZenTuki.IsShoriMonth
             ' The selector returns yyyymm. Adding day 1 makes a date that convertEra can take, so
             ' 202403 becomes 20240301.
-            m_clsMain.ZenYm = (FlgMaster.IsYm * 100) + 1
+            m_clsMain.ZenYm = (dlgZenTuki.IsYm * 100) + 1
             xtxtZenTukiYm.Value = CkrFunc.ConvertDate.convertEra(m_clsMain.ZenYm, ENM_GNEGO_CONV.ENM_EraNameAndTheYearOfTheEra, f_clsConCom)
         Else
             '未選択時
@@ -351,7 +351,7 @@ Public Class CkySetNewYm
     ''' <remarks>
     ''' </remarks>
     Public Function SetDefault() As Boolean
-        Dim strSQL As String
+        Dim strFld As String
         Dim intZenKlkYm As Integer
         Dim intStartTukisu As Integer
         Dim intKyuyoTuki As Integer
@@ -371,8 +371,8 @@ Public Class CkySetNewYm
         ' intNewKbn to 1. Only the last row's value is kept.
         For Each dtr As DataRow In dtbSF001.Rows
 
-            strSQL = String.Format("年月{0}", f_intSyoriTuki)
-            If CnvCInt(dtr.Item(strSQL), 0) <> 0 Then
+            strFld = String.Format("年月{0}", f_intSyoriTuki)
+            If CnvCInt(dtr.Item(strFld), 0) <> 0 Then
                 intNewKbn = 1
             Else
                 intNewKbn = 0
@@ -413,9 +413,9 @@ Public Class CkySetNewYm
 
                     intStartTukisu = 33
                     Do
-                        strSQL = String.Format("年月{0}", intStartTukisu)
+                        strFld = String.Format("年月{0}", intStartTukisu)
 
-                        intKyuyoTuki = CnvCInt(dtr.Item(strSQL), 0)
+                        intKyuyoTuki = CnvCInt(dtr.Item(strFld), 0)
 
                         If intKyuyoTuki <> 0 Then
                             Exit Do
@@ -437,9 +437,9 @@ Public Class CkySetNewYm
 
                     intStartTukisu = 13
                     Do
-                        strSQL = String.Format("年月{0}", intStartTukisu)
+                        strFld = String.Format("年月{0}", intStartTukisu)
 
-                        intKyuyoTuki = CnvCInt(dtr.Item(strSQL), 0)
+                        intKyuyoTuki = CnvCInt(dtr.Item(strFld), 0)
 
                         If intKyuyoTuki <> 0 Then
                             Exit Do
@@ -457,11 +457,11 @@ Public Class CkySetNewYm
             End If
 
             For Each dtr As DataRow In dtbSF001.Rows
-                strSQL = String.Format("年月{0}", intStartTukisu)
-                intLastShoriYm = CnvCInt(dtr.Item(strSQL), 0)
+                strFld = String.Format("年月{0}", intStartTukisu)
+                intLastShoriYm = CnvCInt(dtr.Item(strFld), 0)
 
-                strSQL = String.Format("支給年月日{0}", intStartTukisu)
-                intLastShikyuYmd = CnvCInt(dtr.Item(strSQL), 0)
+                strFld = String.Format("支給年月日{0}", intStartTukisu)
+                intLastShikyuYmd = CnvCInt(dtr.Item(strFld), 0)
             Next
 
             ' With no earlier processing month there is nothing to base a proposal on.
@@ -494,8 +494,8 @@ Public Class CkySetNewYm
 
             For Each dtr As DataRow In dtbSF001.Rows
 
-                strSQL = String.Format("年月{0}", f_intSyoriTuki)
-                intZenKlkYm = CnvCInt(dtr.Item(strSQL), 0)
+                strFld = String.Format("年月{0}", f_intSyoriTuki)
+                intZenKlkYm = CnvCInt(dtr.Item(strFld), 0)
             Next
 
         End If
